@@ -1439,8 +1439,10 @@ Line999:
                     End If
                     iChr = -iChr
                 Next i
-                iCarNum = iCarNum + 1
-                sCarAdd(iCarNum) = sAdd
+                If iCarNum < UBound(sCarAdd) Then
+                    iCarNum = iCarNum + 1
+                    sCarAdd(iCarNum) = sAdd
+                End If
                 sAdd = "00-MA-" & Mid(sAdd, 7, 11)
                 sAdd = "00-MA-" & Mid(sAdd, 7, 11)
                 sAdd = "00-MA-" & Mid(sAdd, 7, 11)

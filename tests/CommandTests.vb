@@ -175,6 +175,18 @@ Public Class CommandTests
         Assert.Equal(RefusedNoEntry, EzDd5ErrorCode("localpath=" & app))
     End Sub
 
+    ' Network cards
+
+    <Fact>
+    Public Sub GetMacAdd_CardsBeyondTheTenSlotsAreReadButNotRecorded()
+        iCarNum = UBound(sCarAdd)
+
+        EzAuth.EzAuth_GetMacAdd()
+
+        Assert.Equal(UBound(sCarAdd), iCarNum)
+        Assert.Equal("00-MA-" & Card.Substring(6), EzAuth.sgEzAuth_MacAdd1)
+    End Sub
+
     ' The code check
 
     <Fact>
