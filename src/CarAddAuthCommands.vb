@@ -8,17 +8,17 @@ Imports Autodesk.AutoCAD.EditorInput
 Public Class CarAddAuthCommands
 
     <CommandMethod("EzDd_5")> _
-    Public Sub InitCarAddSlots()
+    Public Sub CheckAuth()
 
         EzAuth_CodeIni.AuthChkCode_Ini()
         Dim bRet As Boolean
 
-        Dim OXn As Integer
+        Dim i As Integer
 
-        ' Slots 1 to 10 are cleared first, so the warning below only names a product filled in
-        ' during this run.
-        For OXn = 1 To 10
-            sCarAdd(OXn) = ""
+        ' Slots 1 to 10 are cleared first, so the warning below only names a card found during
+        ' this run.
+        For i = 1 To 10
+            sCarAdd(i) = ""
         Next
 
         ' With an empty path, GetObject attaches to the AutoCAD instance already running. This
@@ -61,7 +61,7 @@ Public Class CarAddAuthCommands
         AcadApp = GetObject(, "AutoCAD.Application.17")
         Thisdrawing = AcadApp.ActiveDocument
 
-        Thisdrawing.SetVariable("userr5", (nnum))
+        Thisdrawing.SetVariable("userr5", nnum)
 
     End Sub
 
@@ -72,10 +72,10 @@ Public Class CarAddAuthCommands
 
         EzAuth_CodeIni.AuthChkCode_Ini()
 
-        Dim OXn As Integer
+        Dim i As Integer
 
-        For OXn = 1 To 10
-            sCarAdd(OXn) = ""
+        For i = 1 To 10
+            sCarAdd(i) = ""
         Next
 
         AcadApp = GetObject(, "AutoCAD.Application.17")
@@ -97,10 +97,10 @@ Public Class CarAddAuthCommands
             Exit Sub
         End If
 
-        Dim sCarFileName As String
-        sCarFileName = (EzAuth.sgEzCadAuth_AppPath & "/support/" & "app.dll")
+        Dim sFromFileName As String
+        sFromFileName = EzAuth.sgEzCadAuth_AppPath & "/support/" & "app.dll"
 
-        sCarFileName = EzUtl_ChkFileBackSlash(sCarFileName) ' 檢查轉換反斜線 '路徑
+        sFromFileName = EzUtl_ChkFileBackSlash(sFromFileName) ' 檢查轉換反斜線 '路徑
 
         Dim sToFileName As String
 
@@ -110,7 +110,7 @@ Public Class CarAddAuthCommands
 
         Try
             ' True overwrites any existing app.vlx.
-            My.Computer.FileSystem.CopyFile(sCarFileName, sToFileName, True)
+            My.Computer.FileSystem.CopyFile(sFromFileName, sToFileName, True)
 
         Catch ex As System.Exception
 
