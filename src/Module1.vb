@@ -19,27 +19,27 @@ Module Module1
     ''' Turns backslashes into forward slashes and collapses each run into one, e.g. "C:\\a\b" gives
     ''' "C:/a/b".
     ''' </summary>
-    Public Function EzUtl_ChkFileBackSlash(ByVal s1 As String) As String
-        Dim s As String, i As Integer
+    Public Function EzUtl_ChkFileBackSlash(ByVal sPath As String) As String
+        Dim sResult As String, i As Integer
         Dim iLen As Integer
         Dim b As Boolean
-        s = ""
+        sResult = ""
         b = False
-        iLen = Len(s1)
+        iLen = Len(sPath)
         For i = 1 To iLen
-            If Mid$(s1, i, 1) = "\" Then
+            If Mid$(sPath, i, 1) = "\" Then
                 ' b is True when the previous character was a backslash.
                 If b = True Then
                     GoTo NextItem1
                 End If
-                s = s & "/"
+                sResult = sResult & "/"
                 b = True
             Else
-                s = s & Mid$(s1, i, 1)
+                sResult = sResult & Mid$(sPath, i, 1)
                 b = False
             End If
 NextItem1:
         Next i
-        EzUtl_ChkFileBackSlash = s
+        EzUtl_ChkFileBackSlash = sResult
     End Function
 End Module
