@@ -35,7 +35,7 @@ Module EzAuth
     Public sgEzAuth_sMacAdd As String
     Public sgEzAuth_sAvDate As String
 
-    Sub DisplayIPv6NetworkInterfaces()
+    Sub DisplayIPv4NetworkInterfaces()
 
         Dim nics As System.Net.NetworkInformation.NetworkInterface() = System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
         Dim properties As System.Net.NetworkInformation.IPGlobalProperties = System.Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties()
